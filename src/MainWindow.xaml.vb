@@ -170,6 +170,7 @@ Public Class MainWindow
             vu(i) = New VUMeter()
             ' Meter i sits in column i and receives channel i's peak in dTimer_Tick.
             vu(i).SetValue(Grid.ColumnProperty, i)
+            vu(i).LogScaling = My.Settings.LogScaling
             g.Children.Add(vu(i))
         Next
 
@@ -242,7 +243,7 @@ Public Class MainWindow
         n_cm_Close = New Forms.ToolStripMenuItem("Exit", Nothing, AddressOf n_cm_Close_Click, "Exit")
         n_ContextMenuStrip.Items.Add(n_cm_Close)
 
-        n_Icon.Icon = New Drawing.Icon("icon.ico")
+        n_Icon.Icon = New System.Drawing.Icon("icon.ico")
         n_Icon.Visible = True
         n_Icon.Text = "VUMeters"
         n_Icon.ContextMenuStrip = n_ContextMenuStrip
@@ -562,7 +563,7 @@ Public Class MainWindow
         Me.Topmost = False
         Dim aboutbox As AboutBox1 = New AboutBox1
         aboutbox.ShowDialog()
-        Me.Topmost = True
+        SetStayOnTop()
     End Sub
     Private Sub cmClose_Click(sender As Object, e As EventArgs)
         ' The tray icon is disposed explicitly so it does not remain in the notification area
@@ -627,7 +628,7 @@ Public Class MainWindow
         Me.Topmost = False
         Dim aboutbox As AboutBox1 = New AboutBox1
         aboutbox.ShowDialog()
-        Me.Topmost = True
+        SetStayOnTop()
     End Sub
     Private Sub n_cm_Close_Click(sender As Object, e As EventArgs)
         n_Icon.Dispose()
