@@ -293,6 +293,8 @@ Public Class MainWindow
     Private Sub MainWindow_Closed(sender As Object, e As EventArgs) Handles Me.Closed
         ' Unregisters the callback instance that was registered in InitAudioDevice.
         de.UnregisterEndpointNotificationCallback(notifyClient)
+        ' Any way of closing removes the tray icon, not only the two Exit items.
+        n_Icon?.Dispose()
     End Sub
 
     Private Sub SaveWindowPositionSize()
