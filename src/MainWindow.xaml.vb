@@ -202,7 +202,7 @@ Public Class MainWindow
             ' menus match the saved value the same way.
             Dim o_value = CDbl(i + 1) / 10
             n_cm_Opacity_Values(i) = New Forms.ToolStripMenuItem(o_text, Nothing, AddressOf n_cm_Opacity_Click, o_text)
-            n_cm_Opacity_Values(i).Tag = CDbl(o_value)
+            n_cm_Opacity_Values(i).Tag = o_value
         Next
         n_cm_Opacity.DropDownItems.AddRange(n_cm_Opacity_Values)
         n_ContextMenuStrip.Items.Add(n_cm_Opacity)
