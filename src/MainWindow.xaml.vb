@@ -528,15 +528,13 @@ Public Class MainWindow
         SetAllValuesContextMenu()
     End Sub
     Private Sub cmOpacity_Click(sender As Object, e As EventArgs)
-        Dim menuItm As Double = CDbl(TryCast(sender, MenuItem).Tag)
-        My.Settings.Opacity = menuItm
+        My.Settings.Opacity = CDbl(TryCast(sender, MenuItem).Tag)
         My.Settings.Save()
         SetOpacity()
         SetAllValuesContextMenu()
     End Sub
     Private Sub cmRotate_Click(sender As Object, e As EventArgs)
-        Dim menuItm As Double = CDbl(TryCast(sender, MenuItem).Tag)
-        My.Settings.Rotate = menuItm
+        My.Settings.Rotate = CDbl(TryCast(sender, MenuItem).Tag)
         My.Settings.Save()
         SetRotate()
         SetAllValuesContextMenu()
