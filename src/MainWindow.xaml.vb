@@ -16,7 +16,6 @@ Public Class MainWindow
     Dim newDefaultPlaybackDeviceDetected As Boolean = False
 
     Dim notificationClient As NotificationClientImplementation
-    Private WithEvents notifyClient As IMMNotificationClient
 
     Dim vu() As VUMeter
     Dim dTimer As DispatcherTimer
@@ -105,12 +104,11 @@ Public Class MainWindow
             Dim p As AudioMeterInformationChannels = device.AudioMeterInformation.PeakValues
             channels = p.Count
 
-            notificationClient = New NotificationClientImplementation()
             ' The callback is kept in a field for the window's lifetime so the same instance can
             ' be unregistered on Closed.
-            notifyClient = notificationClient
+            notificationClient = New NotificationClientImplementation()
 
-            de.RegisterEndpointNotificationCallback(notifyClient)
+            de.RegisterEndpointNotificationCallback(notificationClient)
 
             AddHandler notificationClient.DefaultOutputDeviceChanged, AddressOf NewDefaultPlaybackDevice
 
@@ -292,7 +290,7 @@ Public Class MainWindow
 
     Private Sub MainWindow_Closed(sender As Object, e As EventArgs) Handles Me.Closed
         ' Unregisters the callback instance that was registered in InitAudioDevice.
-        de.UnregisterEndpointNotificationCallback(notifyClient)
+        de.UnregisterEndpointNotificationCallback(notificationClient)
         ' Any way of closing removes the tray icon, not only the two Exit items.
         n_Icon?.Dispose()
     End Sub
